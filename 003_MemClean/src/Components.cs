@@ -16,12 +16,18 @@ namespace MemClean
         {
             if (type != MemberTypes.Property && type != MemberTypes.Field) throw new InvalidOperationException("GetValue can only retreive values for Properties or Fields.");
 
+            // Mono names EventHandlerList's private fields with a leading underscore (_head, _handler, ...).
+            if (type == MemberTypes.Field && target.GetType().GetField(name, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic) == null) name = "_" + name;
+
             return target.GetType().InvokeMember(name, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic | (type == MemberTypes.Property ? BindingFlags.GetProperty : BindingFlags.GetField), null, target, null);
         }
 
         private static void SetValue(Object target, String name, MemberTypes type, Object value)
         {
             if (type != MemberTypes.Property && type != MemberTypes.Field) throw new InvalidOperationException("SetValue can only retreive values for Properties or Fields.");
+
+            // Mono names EventHandlerList's private fields with a leading underscore (_head, _handler, ...).
+            if (type == MemberTypes.Field && target.GetType().GetField(name, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic) == null) name = "_" + name;
 
             target.GetType().InvokeMember(name, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic | (type == MemberTypes.Property ? BindingFlags.SetProperty : BindingFlags.SetField), null, target, new object[1] { value });
         }
