@@ -33,6 +33,10 @@ namespace CleanupHelpers
         {
             if (type != MemberTypes.Property && type != MemberTypes.Field)
                 throw new InvalidOperationException ("GetValue can only retreive values for Properties or Fields.");
+            // Mono names EventHandlerList's private fields with a leading underscore (_head, _handler, ...).
+            if (type == MemberTypes.Field &&
+                target.GetType().GetField (name, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance) == null)
+                name = "_" + name;
             return target.GetType().InvokeMember (name,
                                                  BindingFlags.NonPublic |
                                                  BindingFlags.Public |
@@ -47,6 +51,11 @@ namespace CleanupHelpers
         {
             if (type != MemberTypes.Property && type != MemberTypes.Field)
                 throw new InvalidOperationException ("SetValue can only retreive values for Properties or Fields.");
+
+            // Mono names EventHandlerList's private fields with a leading underscore (_head, _handler, ...).
+            if (type == MemberTypes.Field &&
+                target.GetType().GetField (name, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance) == null)
+                name = "_" + name;
 
             target.GetType().InvokeMember (name,
                                           BindingFlags.NonPublic |
