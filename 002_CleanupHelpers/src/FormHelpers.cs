@@ -43,6 +43,10 @@ namespace CleanupHelpers
              if (type != MemberTypes.Field && type != MemberTypes.Property)
                 throw new InvalidOperationException("GetValue can only retreive values for Properties or Fields.");
 
+             // Mono names EventHandlerList's private fields with a leading underscore (_head, _handler, ...).
+             if (type == MemberTypes.Field && target.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public) == null)
+                name = "_" + name;
+
              return target.GetType().InvokeMember(name,
                 (BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public) | (type == MemberTypes.Property ? BindingFlags.GetProperty : BindingFlags.GetField),
                 null, target, null);
