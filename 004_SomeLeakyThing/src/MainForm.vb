@@ -22,6 +22,18 @@ Public Class MainForm
 
     End Sub
 
+    Private Sub ShowSolutionToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShowSolutionToolStripMenuItem.Click
+
+        ' Set before the form is first built, so that its Dispose cleans it through MemClean.
+        Common.Clean = True
+
+        form = Common.frmSomeForm
+        form.MdiParent = Me
+        form.Show()
+        form.WindowState = FormWindowState.Maximized
+
+    End Sub
+
     Private Sub CollectToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CollectToolStripMenuItem.Click
 
         ' The second collection reclaims objects whose finalizers ran during the wait.
