@@ -2,36 +2,12 @@ using System;
 using System.Collections;
 using System.ComponentModel;
 using System.Linq;
-using System.Reflection;
 using System.Windows.Forms;
 using Microsoft.VisualStudio.TestTools.UnitTesting;
+using Fixtures;
 
 namespace CleanupHelpers.Tests
 {
-    public class Child : Form
-    {
-        public int Hits;
-        public Button Button = new Button();
-
-        public Child()
-        {
-            Controls.Add(Button);
-            Button.Click += Count;
-        }
-
-        public void Count(object sender, EventArgs e) { Hits++; }
-    }
-
-    public class Owner : Form
-    {
-        public Form Held;
-    }
-
-    public class Target : Component
-    {
-        public void Handle(object sender, EventArgs e) { }
-    }
-
     public static class Globals
     {
         public static EventHandler Changed;
@@ -61,30 +37,17 @@ namespace CleanupHelpers.Tests
     [TestClass]
     public class CleanupHelpersTests
     {
-        private static void Click(Control control)
-        {
-            typeof(Control).GetMethod("OnClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(control, new object[] { EventArgs.Empty });
-        }
-
-        private static Child ChildOf(Owner owner)
-        {
-            Child child = new Child { Owner = owner };
-            owner.Held = child;
-            owner.Click += child.Count;
-            return child;
-        }
-
         [TestMethod]
         public void FormCleanupReleasesTheFormFromItsOwnerAndItsControls()
         {
             Owner owner = new Owner();
-            Child child = ChildOf(owner);
+            Child child = new Child(owner);
 
             FormHelpers.Cleanup(child, true);
 
             Assert.IsNull(owner.Held);
-            Click(owner);
-            Click(child.Button);
+            Child.RaiseClick(owner);
+            Child.RaiseClick(child.Button);
             Assert.AreEqual(0, child.Hits);
             Assert.IsTrue(child.Button.IsDisposed);
         }
@@ -93,13 +56,13 @@ namespace CleanupHelpers.Tests
         public void FormCleanupWithoutDisposingChangesNothing()
         {
             Owner owner = new Owner();
-            Child child = ChildOf(owner);
+            Child child = new Child(owner);
 
             FormHelpers.Cleanup(child, false);
 
             Assert.AreSame(child, owner.Held);
-            Click(owner);
-            Click(child.Button);
+            Child.RaiseClick(owner);
+            Child.RaiseClick(child.Button);
             Assert.AreEqual(2, child.Hits);
             Assert.IsFalse(child.Button.IsDisposed);
         }

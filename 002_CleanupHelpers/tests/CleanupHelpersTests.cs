@@ -1,35 +1,11 @@
 using System;
 using System.ComponentModel;
-using System.Reflection;
 using System.Windows.Forms;
 using Microsoft.VisualStudio.TestTools.UnitTesting;
+using Fixtures;
 
 namespace CleanupHelpers.Tests
 {
-    public class Child : Form
-    {
-        public int Hits;
-        public Button Button = new Button();
-
-        public Child()
-        {
-            Controls.Add(Button);
-            Button.Click += Count;
-        }
-
-        public void Count(object sender, EventArgs e) { Hits++; }
-    }
-
-    public class Owner : Form
-    {
-        public Form Held;
-    }
-
-    public class Target
-    {
-        public void Handle(object sender, EventArgs e) { }
-    }
-
     public static class Globals
     {
         public static EventHandler Changed;
@@ -43,30 +19,17 @@ namespace CleanupHelpers.Tests
     [TestClass]
     public class CleanupHelpersTests
     {
-        private static void Click(Control control)
-        {
-            typeof(Control).GetMethod("OnClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(control, new object[] { EventArgs.Empty });
-        }
-
-        private static Child ChildOf(Owner owner)
-        {
-            Child child = new Child { Owner = owner };
-            owner.Held = child;
-            owner.Click += child.Count;
-            return child;
-        }
-
         [TestMethod]
         public void FormUnsubscribeReleasesTheFormFromItsOwnerAndItsControls()
         {
             Owner owner = new Owner();
-            Child child = ChildOf(owner);
+            Child child = new Child(owner);
 
             FormHelpers.Unsubscribe(child, true);
 
             Assert.IsNull(owner.Held);
-            Click(owner);
-            Click(child.Button);
+            Child.RaiseClick(owner);
+            Child.RaiseClick(child.Button);
             Assert.AreEqual(0, child.Hits);
         }
 
@@ -74,13 +37,13 @@ namespace CleanupHelpers.Tests
         public void FormUnsubscribeWithoutDisposingChangesNothing()
         {
             Owner owner = new Owner();
-            Child child = ChildOf(owner);
+            Child child = new Child(owner);
 
             FormHelpers.Unsubscribe(child, false);
 
             Assert.AreSame(child, owner.Held);
-            Click(owner);
-            Click(child.Button);
+            Child.RaiseClick(owner);
+            Child.RaiseClick(child.Button);
             Assert.AreEqual(2, child.Hits);
         }
 

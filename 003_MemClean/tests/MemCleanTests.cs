@@ -1,36 +1,12 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
-using System.Reflection;
 using System.Windows.Forms;
 using Microsoft.VisualStudio.TestTools.UnitTesting;
+using Fixtures;
 
 namespace MemClean.Tests
 {
-    public class Child : Form
-    {
-        public int Hits;
-        public Button Button = new Button();
-
-        public Child()
-        {
-            Controls.Add(Button);
-            Button.Click += Count;
-        }
-
-        public void Count(object sender, EventArgs e) { Hits++; }
-    }
-
-    public class Owner : Form
-    {
-        public Form Held;
-    }
-
-    public class Target : Component
-    {
-        public void Handle(object sender, EventArgs e) { }
-    }
-
     public static class Globals
     {
         public static EventHandler Changed;
@@ -55,30 +31,17 @@ namespace MemClean.Tests
     [TestClass]
     public class MemCleanTests
     {
-        private static void Click(Control control)
-        {
-            typeof(Control).GetMethod("OnClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(control, new object[] { EventArgs.Empty });
-        }
-
-        private static Child ChildOf(Owner owner)
-        {
-            Child child = new Child { Owner = owner };
-            owner.Held = child;
-            owner.Click += child.Count;
-            return child;
-        }
-
         [TestMethod]
         public void FormsCleanReleasesTheFormFromItsOwnerAndItsControls()
         {
             Owner owner = new Owner();
-            Child child = ChildOf(owner);
+            Child child = new Child(owner);
 
             Forms.Clean(child, true);
 
             Assert.IsNull(owner.Held);
-            Click(owner);
-            Click(child.Button);
+            Child.RaiseClick(owner);
+            Child.RaiseClick(child.Button);
             Assert.AreEqual(0, child.Hits);
             Assert.IsTrue(child.Button.IsDisposed);
         }
@@ -87,13 +50,13 @@ namespace MemClean.Tests
         public void FormsCleanWithoutDisposingChangesNothing()
         {
             Owner owner = new Owner();
-            Child child = ChildOf(owner);
+            Child child = new Child(owner);
 
             Forms.Clean(child, false);
 
             Assert.AreSame(child, owner.Held);
-            Click(owner);
-            Click(child.Button);
+            Child.RaiseClick(owner);
+            Child.RaiseClick(child.Button);
             Assert.AreEqual(2, child.Hits);
             Assert.IsFalse(child.Button.IsDisposed);
         }
@@ -107,7 +70,7 @@ namespace MemClean.Tests
             Forms.Clean(child, true);
 
             Assert.IsTrue(child.Button.IsDisposed);
-            Click(child);
+            Child.RaiseClick(child);
             Assert.AreEqual(1, child.Hits);
         }
 
