@@ -16,12 +16,12 @@ Public Class MainFormTests
     ' LeakyEvents.SomeEvent and a delegate in ToolStripForm's shared dictionary.
     Private Shared Function Holders(ByVal main As MainForm, ByVal form As ToolStripForm) As Boolean()
         Dim handlers As [Delegate] = CType(Field("LeakyEvents", "SomeEventEvent"), [Delegate])
-        Dim entries As New ArrayList(CType(Field("ToolStripForm", "infragisticsDictionary"), ICollection))
+        Dim entries As IDictionary = CType(Field("ToolStripForm", "infragisticsDictionary"), IDictionary)
         Return New Boolean() {
             Field("Common", "_frmSomeForm") Is form,
             Field("MainForm", "form", main) Is form,
-            handlers IsNot Nothing AndAlso Array.Exists(handlers.GetInvocationList(), Function(handler) handler.Target Is form),
-            entries.ToArray().Any(Function(entry) CType(CType(entry, DictionaryEntry).Value, [Delegate]).Target Is form)}
+            handlers IsNot Nothing AndAlso handlers.GetInvocationList().Any(Function(handler) handler.Target Is form),
+            entries.Values.Cast(Of [Delegate])().Any(Function(handler) handler.Target Is form)}
     End Function
 
     Private Shared Function Open(ByVal main As MainForm, ByVal item As String) As ToolStripForm
