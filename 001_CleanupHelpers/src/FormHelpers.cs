@@ -46,7 +46,8 @@ namespace CleanupHelpers
         /// </summary>
         private static void DrillDown(Control.ControlCollection controls, Form target, bool disposing)
         {
-            foreach (Control c in controls)
+            // A copy is walked: disposing a control takes it out of the live collection.
+            foreach (Control c in new System.Collections.ArrayList(controls))
             {
                 if (c.Controls != null)
                     DrillDown(c.Controls, target, disposing);

@@ -50,6 +50,7 @@ namespace CleanupHelpers.Tests
             Child.RaiseClick(child.Button);
             Assert.AreEqual(0, child.Hits);
             Assert.IsTrue(child.Button.IsDisposed);
+            Assert.IsTrue(child.Label.IsDisposed);
         }
 
         [TestMethod]

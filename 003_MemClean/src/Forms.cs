@@ -47,7 +47,8 @@ namespace MemClean
         /// </summary>
         private static void DrillDown(Control.ControlCollection controls, Form target, bool disposing)
         {
-            foreach (Control control in controls)
+            // A copy is walked: disposing a control takes it out of the live collection.
+            foreach (Control control in new System.Collections.ArrayList(controls))
             {
                 if (control.Controls != null) DrillDown(control.Controls, target, disposing);
 

@@ -7,16 +7,18 @@ using System.Windows.Forms;
 namespace Fixtures
 {
     /// <summary>
-    /// A form with a button; Count counts the clicks that reach it.
+    /// A form with a button and a label; Count counts the clicks that reach it.
     /// </summary>
     public class Child : Form
     {
         public int Hits;
         public Button Button = new Button();
+        public Label Label = new Label();
 
         public Child()
         {
             Controls.Add(Button);
+            Controls.Add(Label);
             Button.Click += Count;
         }
 

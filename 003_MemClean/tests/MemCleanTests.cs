@@ -44,6 +44,7 @@ namespace MemClean.Tests
             Child.RaiseClick(child.Button);
             Assert.AreEqual(0, child.Hits);
             Assert.IsTrue(child.Button.IsDisposed);
+            Assert.IsTrue(child.Label.IsDisposed);
         }
 
         [TestMethod]
