@@ -93,10 +93,10 @@ namespace CleanupHelpers
                     if (!((IList) list).IsReadOnly)
                     {
                         Type t = list.GetType();
-                        // Generic lists are never touched here; only non-generic lists reach the
-                        // element cleanup.
+                        // Generic lists are never touched here, nor arrays when a target is given:
+                        // an array has a fixed size, so no element can be removed from it.
                         if (!t.IsGenericType &&
-                            (t.IsArray && t.GetElementType().IsValueType && t.GetElementType().Equals(typeof(string))) == false)
+                            (t.IsArray && target != null) == false)
                         {
                             Cleanup((IList) list, target);
                         }

@@ -13,6 +13,7 @@ namespace CleanupHelpers.Tests
         public static EventHandler Changed;
         public static ArrayList List = new ArrayList();
         public static Hashtable Map = new Hashtable();
+        public static object[] Array = new object[1];
         public static Component Held, Other;
     }
 
@@ -77,6 +78,7 @@ namespace CleanupHelpers.Tests
             Globals.List.AddRange(new object[] { target, other });
             Globals.Map["target"] = target;
             Globals.Map["other"] = other;
+            Globals.Array[0] = target; // an array has a fixed size: it is passed over, not shrunk
             Globals.Held = target;
             Globals.Other = other;
 
