@@ -107,12 +107,11 @@ namespace CleanupHelpers
 
                       if (handler != null)
                       {
-                         object t = GetValue(handler, "Target", MemberTypes.Property);
-
-                         if (t != null && target != null)
+                         if (target != null)
                          {
-                            if (t.Equals(target))
-                               events.RemoveHandler(GetValue(current, "key", MemberTypes.Field), handler as Delegate);
+                            // Only the target's own handlers go; the others stay under the same key.
+                            events.RemoveHandler(GetValue(current, "key", MemberTypes.Field), handler as Delegate);
+                            events.AddHandler(GetValue(current, "key", MemberTypes.Field), EventHelpers.Unsubscribe(handler as Delegate, target));
                          }
                          else
                          {

@@ -19,18 +19,27 @@ namespace CleanupHelpers.Tests
     [TestClass]
     public class CleanupHelpersTests
     {
+        static int Tallies;
+        static void Tally(object sender, EventArgs e) { Tallies++; }
+
         [TestMethod]
         public void FormUnsubscribeReleasesTheFormFromItsOwnerAndItsControls()
         {
             Owner owner = new Owner();
+            Button button = new Button();
+            owner.Controls.Add(button);
+            button.Click += Tally;
+            owner.Click += Tally;
             Child child = new Child(owner);
 
             FormHelpers.Unsubscribe(child, true);
 
             Assert.IsNull(owner.Held);
             Child.RaiseClick(owner);
+            Child.RaiseClick(button);
             Child.RaiseClick(child.Button);
             Assert.AreEqual(0, child.Hits);
+            Assert.AreEqual(2, Tallies); // the static handlers that the owner holds stay
         }
 
         [TestMethod]
