@@ -50,10 +50,9 @@ namespace CleanupHelpers
                 {
                    field.SetValue(parent, Unsubscribe(value as Delegate, target));
                 }
-                else if (value is Component)
+                else if (value is Component && value.Equals(target))
                 {
-                   // Every Component-valued field is set to null, whether or not it refers to
-                   // target.
+                   // Only a Component field that holds the target itself is set to null.
                    field.SetValue(parent, null);
                 }
              }

@@ -14,6 +14,7 @@ namespace CleanupHelpers.Tests
     public class Holder
     {
         public EventHandler Changed;
+        public Component Held, Other;
     }
 
     [TestClass]
@@ -75,10 +76,14 @@ namespace CleanupHelpers.Tests
             Holder holder = new Holder();
             holder.Changed = target.Handle;
             holder.Changed += other.Handle;
+            holder.Held = target;
+            holder.Other = other;
 
             EventHelpers.Unsubscribe(holder, target);
 
             CollectionAssert.AreEqual(new Delegate[] { (EventHandler)other.Handle }, holder.Changed.GetInvocationList());
+            Assert.IsNull(holder.Held);
+            Assert.AreSame(other, holder.Other);
         }
 
         [TestMethod]
