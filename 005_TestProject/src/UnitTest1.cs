@@ -76,11 +76,11 @@ namespace TestProject
             {
             var bla = new SomeThing();
 
-            // Due time 35000 ms with period -1 fires the callback once; the SomeThing passed as
-            // state stays reachable through the timer until then.
+            // Due time 35000 ms with an infinite period fires the callback once; the SomeThing
+            // passed as state stays reachable through the timer until then.
             timer = new System.Threading.Timer(
                 callback,
-                bla, 35000, -1);
+                bla, 35000, Timeout.Infinite);
 
             bla.Dispose();
 
@@ -98,7 +98,7 @@ namespace TestProject
 
             // Blocks the test thread with no timeout, so this test never finishes by itself; the
             // timer callback runs on a pool thread and cannot end it.
-            Thread.Sleep(-1);
+            Thread.Sleep(Timeout.Infinite);
             }
 
         [TestMethod]
