@@ -33,19 +33,19 @@ namespace TestProject
         [TestMethod]
         public void DisposeTest1()
             {
-            var bla = new SomeThing();
+            var thing = new SomeThing();
 
-            bla.Dispose();
-            string b = bla.bigString.Replace(" ", "!");
+            thing.Dispose();
+            string b = thing.bigString.Replace(" ", "!");
             }
 
         [TestMethod]
         public void DisposeTest2()
             {
-            var bla = new SomeThing();
+            var thing = new SomeThing();
 
-            bla.Dispose();
-            // Dispose frees no memory; the local still references bla, so these collections cannot
+            thing.Dispose();
+            // Dispose frees no memory; the local still references thing, so these collections cannot
             // reclaim its string and the read below still succeeds.
             System.GC.Collect();
             System.GC.WaitForPendingFinalizers();
@@ -59,7 +59,7 @@ namespace TestProject
             System.GC.WaitForPendingFinalizers();
             System.GC.Collect();
 
-            string b = bla.bigString.Replace(" ", "!");
+            string b = thing.bigString.Replace(" ", "!");
             }
 
         void callback(object state)
@@ -74,15 +74,15 @@ namespace TestProject
         [TestMethod]
         public void DisposeTest3()
             {
-            var bla = new SomeThing();
+            var thing = new SomeThing();
 
             // Due time 35000 ms with an infinite period fires the callback once; the SomeThing
             // passed as state stays reachable through the timer until then.
             timer = new System.Threading.Timer(
                 callback,
-                bla, 35000, Timeout.Infinite);
+                thing, 35000, Timeout.Infinite);
 
-            bla.Dispose();
+            thing.Dispose();
 
             System.GC.Collect();
             System.GC.WaitForPendingFinalizers();
@@ -104,13 +104,13 @@ namespace TestProject
         [TestMethod]
         public void DisposeTest4()
             {
-            SomeThing bla = null;
-            // The using block calls Dispose on exit but leaves bla assigned, so bigString is still
+            SomeThing thing = null;
+            // The using block calls Dispose on exit but leaves thing assigned, so bigString is still
             // readable afterwards.
-            using (bla = new SomeThing())
+            using (thing = new SomeThing())
                 {
                 }
-            string b = bla.bigString.Replace(" ", "!");
+            string b = thing.bigString.Replace(" ", "!");
             }
 
         public class SomeThing : IDisposable
