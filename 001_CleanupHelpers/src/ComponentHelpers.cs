@@ -195,7 +195,7 @@ namespace CleanupHelpers
                 {
                     if (eventsValue is EventHandlerList) Cleanup ((EventHandlerList) eventsValue, parent, target);
                     else if (eventsValue is IDictionary)
-                        CollectionHelpers.Cleanup ((ICollection) (IDictionary) eventsValue, target);
+                        CollectionHelpers.Cleanup ((ICollection) eventsValue, target);
                 }
             }
         }

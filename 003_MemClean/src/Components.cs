@@ -162,7 +162,7 @@ namespace MemClean
                     {
                         // Some components return a dictionary instead of an EventHandlerList; that
                         // form is cleaned as a collection.
-                        if (events is IDictionary) Collections.Clean((ICollection)(IDictionary)events, target);
+                        if (events is IDictionary) Collections.Clean((ICollection)events, target);
                     }
                 }
             }
