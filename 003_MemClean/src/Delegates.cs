@@ -16,9 +16,7 @@ namespace MemClean
             }
             else
             {
-                Delegate[] list = handler.GetInvocationList();
-
-                foreach (Delegate subscriber in list)
+                foreach (Delegate subscriber in handler.GetInvocationList())
                 {
                     // Static method subscribers have a null Target and are always kept.
                     if (subscriber.Target != null && subscriber.Target.Equals(target)) handler = Delegate.Remove(handler, subscriber);
