@@ -5,8 +5,8 @@ using System.Reflection;
 
 namespace CleanupHelpers
 {
+   /// <summary>EventHelpers library helps event delegates.</summary>
    public static class EventHelpers
-    /// <summary>EventHelpers library helps event delegates.</summary>
     {
        #region Methods - Private
 

@@ -7,8 +7,8 @@ using System.Windows.Forms;
 
 namespace CleanupHelpers
 {
+   /// <summary>FormHelpers facilitate working with windows forms.</summary>
    public static class FormHelpers
-    /// <summary>FormHelpers facilitate working with windows forms.</summary>
     {
        #region Methods - Private
      
