@@ -63,7 +63,7 @@ End Class
 Public Class OjectCreator
     Implements IModule
 
-#Region "Implementation of IOjectCreator"
+#Region "Implementation of IModule"
     Public Function GetForm(ByVal sName As String) As Object Implements IModule.GetForm
         ' Every name returns the same form, and a Nothing name throws on ToLower.
         Select Case sName.ToLower
